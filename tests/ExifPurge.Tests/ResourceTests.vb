@@ -10,7 +10,7 @@ Imports Xunit
 Public Class ResourceTests
 
     <Fact>
-    Public Sub PagesAreCompiledIntoTheProgram()
+    Public Sub PagesAndImagesAreCompiledIntoTheProgram()
         Dim exe = Path.Combine(AppContext.BaseDirectory, "ExifPurge.exe")
         Dim keys As New List(Of String)
         Using stream = Assembly.LoadFile(exe).GetManifestResourceStream("ExifPurge.g.resources"), reader As New ResourceReader(stream)
@@ -20,7 +20,9 @@ Public Class ResourceTests
             End While
         End Using
 
-        For Each name In {"mainwindow.baml", "dialogwindow.baml"}
+        For Each name In {"mainwindow.baml", "dialogwindow.baml", "images/image.png", "images/checkmark.png",
+                          "images/banners/photojoiner1.png", "images/banners/umark1.png", "images/banners/umark2.png",
+                          "images/banners/umark3.png", "images/banners/umark4.png"}
             Assert.Contains(name, keys)
         Next
     End Sub
