@@ -130,16 +130,15 @@ Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Runs on the worker thread and reports each image's list index as UserState after its save
-    ''' attempt.
+    ''' Runs on the worker thread and reports each saved image's list index as UserState; an image
+    ''' that fails to save is not reported and keeps its icon.
     ''' </summary>
     Private Sub bw_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
         Dim worker = CType(sender, BackgroundWorker)
 
         Dim i As Integer
         For i = 0 To Images.Count - 1
-            SavePurgedImage(Images(i))
-            worker.ReportProgress(10, i)
+            If SavePurgedImage(Images(i)) Then worker.ReportProgress(10, i)
         Next
     End Sub
 
