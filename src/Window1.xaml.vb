@@ -13,7 +13,7 @@ Public Class MainWindow
     Private Images As New ArrayList
     Private SaveLocation As String
 
-    Private Sub btnAddImaages_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnAddImaages.Click
+    Private Sub btnAddImages_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnAddImages.Click
         Dim fileDialog As New Microsoft.Win32.OpenFileDialog
         fileDialog.Filter = "Jpg Images|*.jpg; *.jpeg"
         fileDialog.Multiselect = True
@@ -154,7 +154,7 @@ Public Class MainWindow
 
         lstImages.ScrollIntoView(lstImages.Items(e.UserState))
 
-        btnAddImaages.Content = String.Format("{0} of {1} saved", e.UserState + 1, lstImages.Items.Count)
+        btnAddImages.Content = String.Format("{0} of {1} saved", e.UserState + 1, lstImages.Items.Count)
     End Sub
 
     ''' <summary>
@@ -162,7 +162,7 @@ Public Class MainWindow
     ''' </summary>
     Private Sub bw_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
         EnableControls()
-        btnAddImaages.Content = "Select Images"
+        btnAddImages.Content = "Select Images"
         Cursor = Input.Cursors.Arrow
 
         Dim d As New DialogWindow
@@ -220,7 +220,7 @@ Public Class MainWindow
 
     Private Sub EnableControls()
         txtSaveLocation.IsEnabled = True
-        btnAddImaages.IsEnabled = True
+        btnAddImages.IsEnabled = True
         btnSelectFolder.IsEnabled = True
         btnPurgeExifData.IsEnabled = True
         lstImages.IsEnabled = True
@@ -228,7 +228,7 @@ Public Class MainWindow
 
     Private Sub DisableControls()
         txtSaveLocation.IsEnabled = False
-        btnAddImaages.IsEnabled = False
+        btnAddImages.IsEnabled = False
         btnSelectFolder.IsEnabled = False
         btnPurgeExifData.IsEnabled = False
         ' Disabling the list keeps the Delete key from removing items during processing.
